@@ -53,10 +53,9 @@ Module LayoutServer
 
     Function Check(Command As String) As String
         Dim Fields() As String = Command.Split(";"c)
-        If Not FieldCounts.ContainsKey(Fields(0)) Then Return "1;Unbekannter Kommandocode '" & Fields(0) & "'"
-        If Fields.Length <> FieldCounts(Fields(0)) Then
-            Return "1;Kommando " & Fields(0) & " braucht " & FieldCounts(Fields(0)) & " Felder, nicht " & Fields.Length
-        End If
+        Dim Count As Integer
+        If Not FieldCounts.TryGetValue(Fields(0), Count) Then Return "1;Unbekannter Kommandocode '" & Fields(0) & "'"
+        If Fields.Length <> Count Then Return "1;Kommando " & Fields(0) & " braucht " & Count & " Felder, nicht " & Fields.Length
         Return "0"
     End Function
 
