@@ -77,10 +77,14 @@ Public Class Form1
                 End If
             Case "151" 'Rückmelder
                 If I(2) = "WR" = True And I(3) = "0" = True Then
-                    Send_Command("371;Lok1;1;160")
+                    If Send_Command("371;Lok1;1;160") = False Then
+                        C_Fehler()
+                    End If
                 Else
                     If I(2) = "WR" = True And I(3) = "1" = True Then
-                        Send_Command("371;Lok1;1;220")
+                        If Send_Command("371;Lok1;1;220") = False Then
+                            C_Fehler()
+                        End If
                     End If
                 End If
                 'Hier Code einfügen
@@ -114,7 +118,12 @@ Public Class Form1
 
     Private Sub BConnect_Click(sender As Object, e As EventArgs) Handles BConnect.Click
         Connect("127.0.0.1", 31285, 31286)
-        Send_Command("41;0")
+        ' A failed Connect leaves its exception in CE_Error; a half-open link is closed again.
+        If CE_Error IsNot Nothing OrElse Send_Command("41;0") = False Then
+            Disconnect()
+            C_Fehler()
+            Exit Sub
+        End If
         BConnect.Enabled = False
         BDisconnect.Enabled = True
     End Sub

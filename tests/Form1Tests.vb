@@ -40,15 +40,17 @@ Public Class Form1Tests
         Return Client.Result
     End Function
 
-    ' Clicks Connect, takes both connections and accepts the first command, as the server does.
-    Private Function ConnectForm() As String
+    ' Clicks Connect, takes both connections and answers the first command, as the server does;
+    ' a rejection is shown in the message box with the title Box, which is then closed.
+    Private Function ConnectForm(Optional Reply As String = "0", Optional Box As String = Nothing) As String
         Dim Clicked = Form.BeginInvoke(Sub() Form.BConnect.PerformClick())
         CClient = Accept(Commands)
         EClient = Accept(Events)
         CReader = New StreamReader(CClient.GetStream())
         CWriter = New StreamWriter(CClient.GetStream()) With {.AutoFlush = True}
         EWriter = New StreamWriter(EClient.GetStream()) With {.AutoFlush = True}
-        Dim First = Answer()
+        Dim First = Answer(Reply)
+        If Box IsNot Nothing Then CloseMessageBox(Box)
         Assert.True(Clicked.AsyncWaitHandle.WaitOne(10000), "Connect did not return")
         Return First
     End Function
@@ -60,11 +62,28 @@ Public Class Form1Tests
         Return Command
     End Function
 
+    ' Waits for the message box with this title and closes it.
+    Private Sub CloseMessageBox(Title As String)
+        Dim Box As Form = Nothing
+        Assert.True(SpinWait.SpinUntil(Function()
+                                           Box = Form.Invoke(Function() Application.OpenForms.Cast(Of Form)().FirstOrDefault(Function(F) F.Text = Title))
+                                           Return Box IsNot Nothing
+                                       End Function, 10000), "no message box " & Title)
+        Box.Invoke(Sub() Box.Close())
+    End Sub
+
     <Fact>
     Sub ConnectOpensBothPortsAndSwitchesTheButtons()
         Assert.Equal("41;0", ConnectForm())
         Assert.False(Form.Invoke(Function() Form.BConnect.Enabled))
         Assert.True(Form.Invoke(Function() Form.BDisconnect.Enabled))
+    End Sub
+
+    <Fact>
+    Sub RejectedConnectIsShownAndClosesTheLink()
+        ConnectForm("1;Nicht bereit", "Kommandofehler")
+        Assert.Null(CReader.ReadLine())
+        Assert.True(Form.Invoke(Function() Form.BConnect.Enabled))
     End Sub
 
     <Fact>
@@ -82,6 +101,9 @@ Public Class Form1Tests
         EWriter.WriteLine("150;R1;BremsL")
         Assert.Equal({"371;Lok1;1;100", "305;WL;1", "305;WR;0"}, {Answer(), Answer(), Answer()})
         Assert.Equal("150;R1;BremsL", Form.Invoke(Function() Form.LEvents.Text))
+        EWriter.WriteLine("151;R1;WR;0")
+        Assert.Equal("371;Lok1;1;160", Answer("1;Lok1 antwortet nicht"))
+        CloseMessageBox("Kommandofehler")
     End Sub
 
     <Fact>
@@ -124,5 +146,9 @@ Public Class Form1Tests
         Assert.NotNull(CE_Error)
         Assert.False(Send_Command("41;0"))
         Assert.NotNull(CE_Error)
+        Dim Clicked = Form.BeginInvoke(Sub() Form.BConnect.PerformClick())
+        CloseMessageBox("Systemfehler")
+        Assert.True(Clicked.AsyncWaitHandle.WaitOne(10000))
+        Assert.True(Form.Invoke(Function() Form.BConnect.Enabled))
     End Sub
 End Class
